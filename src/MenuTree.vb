@@ -436,7 +436,7 @@ Public Class MenuTree
         ' the user.
         ls_SQL = "Delete from C910_PersBild where "
         ls_SQL = ls_SQL + " C910_FirmaNr = '" + SqlStr(G_Comp.Nr) + "' and "
-        ls_SQL = ls_SQL + " C910_PersNr = " + APersNr.ToString
+        ls_SQL = ls_SQL + " C910_Nr = " + APersNr.ToString
         Try
             lo_Cmd = SysVar.DBCon.CreateCommand
             lo_Cmd.CommandText = ls_SQL
