@@ -639,7 +639,23 @@ Public Class MenuTree
                 FMenueItem = Value
             End Set
         End Property
+        ''' <summary>
+        ''' Hängt die Gruppe mit ihrem Titel an rootNode an, darunter je Eintrag den Schlüssel sowie
+        ''' Name und Text des TreeNode.
+        ''' </summary>
         Public Sub Save(rootNode As XmlNode)
+            Dim lo_Group As XmlElement = rootNode.OwnerDocument.CreateElement("MenueGroup")
+            Dim lo_Item As XmlElement
+
+            lo_Group.SetAttribute("Title", FTitle)
+            For Each lo_Entry As KeyValuePair(Of String, TreeNode) In FMenueItem
+                lo_Item = rootNode.OwnerDocument.CreateElement("MenueItem")
+                lo_Item.SetAttribute("Key", lo_Entry.Key)
+                lo_Item.SetAttribute("Name", lo_Entry.Value.Name)
+                lo_Item.SetAttribute("Text", lo_Entry.Value.Text)
+                lo_Group.AppendChild(lo_Item)
+            Next
+            rootNode.AppendChild(lo_Group)
         End Sub
 
     End Class
