@@ -28,7 +28,7 @@ Public Class ks000
         ls_SQL = ls_SQL & " order by " & String.Join(", ", ls_Cols)
         lo_Values.Insert(0, ls_SQL)
         AWhereVal = lo_Values.ToArray
-        Return Fill(ATable, lo_Values.ToArray).DataSet
+        Return Fill(ATable, CType(AWhereVal, Object())).DataSet
     End Function
 
     ''' <summary>
