@@ -353,6 +353,7 @@ Public Class MenuTree
 
         ls_SQL = "Select * from C910_PersBild"
         ls_SQL = ls_SQL + " where "
+        ls_SQL = ls_SQL + " C910_FirmaNr = '" + SqlStr(G_Comp.Nr) + "' and "
         ls_SQL = ls_SQL + " C910_nr = " + APersNr.ToString
         llds_Data = ks000.GetDataSql("C910_PersBild", ls_SQL, llto_WhereVal)
         If Not llds_Data Is Nothing Then
@@ -398,6 +399,7 @@ Public Class MenuTree
         ' back.
         ls_SQL = "Select * from C910_PersBild"
         ls_SQL = ls_SQL + " where "
+        ls_SQL = ls_SQL + " C910_FirmaNr = '" + SqlStr(G_Comp.Nr) + "' and "
         ls_SQL = ls_SQL + " C910_nr = " + APersNr.ToString
         llds_Data = ks000.GetDataSql("C910_PersBild", ls_SQL, llto_WhereVal)
         If Not llds_Data Is Nothing Then
@@ -781,6 +783,9 @@ Public Class MenuTree
             AFunction = Microsoft.VisualBasic.LTrim(AFunction)
             Do While lb_End = False
                 ls_Word = GetWordDel(AFunction)
+                ' Without a further space no word is split off, so the rule is done.
+                lb_End = (ls_Word.Length = 0)
+                AFunction = Microsoft.VisualBasic.LTrim(AFunction)
                 lb_Method = CheckMethod(ls_Word)
                 If lb_Method Then
                 Else
@@ -818,7 +823,7 @@ Public Class MenuTree
             lPos = InStr(ASource, " ")
             If lPos > 0 Then
                 ls_Word = Mid(ASource, 1, lPos - 1)
-                ASource = Mid(ASource, lPos, ASource.Length - lPos)
+                ASource = Mid(ASource, lPos, ASource.Length - lPos + 1)
             End If
             Return ls_Word
 

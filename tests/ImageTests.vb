@@ -39,12 +39,15 @@ Public Class ImageTests
     End Function
 
     <Fact>
-    Public Sub C910WriteFile_InsertsThenUpdatesTheRow()
+    Public Sub C910WriteFile_InsertsThenUpdatesTheRowOfItsCompany()
         Using lo_Con = TestDb.Open("")
             MenuTree.C910WriteFile(7, "a.jpg", Drawn(20, 10))
             Assert.Equal("01|7|a.jpg|tester|True20x10", Rows("select C910_FirmaNr, C910_Nr, C910_File, C910_User, C910_Bild from C910_PersBild"))
             MenuTree.C910WriteFile(7, "b.jpg", Drawn(30, 15))
             Assert.Equal("7|b.jpg|True30x15", Rows("select C910_Nr, C910_File, C910_Bild from C910_PersBild"))
+            G_Comp.Nr = "02"
+            MenuTree.C910WriteFile(7, "c.jpg", Drawn(40, 20))
+            Assert.Equal("01|b.jpg|True30x15;02|c.jpg|True40x20", Rows("select C910_FirmaNr, C910_File, C910_Bild from C910_PersBild order by C910_FirmaNr"))
         End Using
     End Sub
 
