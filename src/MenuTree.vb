@@ -335,17 +335,14 @@ Public Class MenuTree
         Dim lb_Insert As Boolean = True
         Dim lb_Neu As Boolean = True
 
-        '--- Mit Picturebox ins Memorystream übertragen ---------------------------------------
-        Dim lregf_Stream As IO.MemoryStream = New MemoryStream
+        '--- Bild ins Memorystream übertragen -------------------------------------------------
+        Dim lo_Stream As IO.MemoryStream = New MemoryStream
         Dim lb_Error As Boolean = False
-        Dim lpb_IMG1 As New System.Windows.Forms.PictureBox()
         ' The image is encoded to JPEG before any database access. If encoding fails, the method
         ' leaves without touching the tables.
         Try
-            lregf_Stream = New IO.MemoryStream()
-            AImage.Save(lregf_Stream, System.Drawing.Imaging.ImageFormat.Jpeg)
+            AImage.Save(lo_Stream, System.Drawing.Imaging.ImageFormat.Jpeg)
         Catch ex As Exception
-            lpb_IMG1.Dispose()
             lb_Error = True
         End Try
         If lb_Error Then Exit Sub
@@ -410,22 +407,21 @@ Public Class MenuTree
 
                     ' The file name is overwritten on existing rows as well.
                     lldr_Row("C910_File") = AFileName
-                    '--- Bytes aus regf Buffer holen ------------------------------------
+                    '--- Bytes aus dem Buffer holen -------------------------------------
                     Dim lb_Bytes() As Byte 'Byte Array erzeugen
 
                     ' VB ReDim takes the upper bound, so a 5000-byte stream gives ReDim (4999),
                     ' i.e. 5000 elements.
-                    ReDim lb_Bytes(lregf_Stream.Length - 1) 'Größe des Arrays festlegen
+                    ReDim lb_Bytes(lo_Stream.Length - 1) 'Größe des Arrays festlegen
                     ' Save left the position at the end, so without the rewind Read would copy
                     ' nothing.
-                    lregf_Stream.Position = 0 'Position im Buffer auf Anfang setzen
-                    lregf_Stream.Read(lb_Bytes, 0, lregf_Stream.Length) 'Bytes aus dem Buffer holen
+                    lo_Stream.Position = 0 'Position im Buffer auf Anfang setzen
+                    lo_Stream.Read(lb_Bytes, 0, lo_Stream.Length) 'Bytes aus dem Buffer holen
                     lldr_Row("C910_Bild") = lb_Bytes
                 End If
                 ks000.UpdateData(lldt_Table, llto_WhereVal)
             End If
         End If
-        lpb_IMG1.Dispose()
     End Sub
 
     Public Shared Sub C910Delete(ByVal APersNr As Long)
@@ -475,15 +471,12 @@ Public Class MenuTree
         Dim lb_Insert As Boolean = True
         Dim lb_Neu As Boolean = True
 
-        '--- Mit Picturebox ins Memorystream übertragen ---------------------------------------
-        Dim lregf_Stream As IO.MemoryStream = New MemoryStream
+        '--- Bild ins Memorystream übertragen -------------------------------------------------
+        Dim lo_Stream As IO.MemoryStream = New MemoryStream
         Dim lb_Error As Boolean = False
-        Dim lpb_IMG1 As New System.Windows.Forms.PictureBox()
         Try
-            lregf_Stream = New IO.MemoryStream()
-            AImage.Save(lregf_Stream, System.Drawing.Imaging.ImageFormat.Jpeg)
+            AImage.Save(lo_Stream, System.Drawing.Imaging.ImageFormat.Jpeg)
         Catch ex As Exception
-            lpb_IMG1.Dispose()
             lb_Error = True
         End Try
         If lb_Error Then Exit Sub
@@ -535,20 +528,19 @@ Public Class MenuTree
                 If lldt_Table.Rows.Count > 0 Then
                     lldr_Row = lldt_Table.Rows(0)
 
-                    '--- Bytes aus regf Buffer holen ------------------------------------
+                    '--- Bytes aus dem Buffer holen -------------------------------------
                     Dim lb_Bytes() As Byte 'Byte Array erzeugen
 
                     ' Upper bound is Length - 1, so the array holds exactly Length bytes.
-                    ReDim lb_Bytes(lregf_Stream.Length - 1) 'Größe des Arrays festlegen
+                    ReDim lb_Bytes(lo_Stream.Length - 1) 'Größe des Arrays festlegen
                     ' Rewind, since Save leaves the stream position at its end.
-                    lregf_Stream.Position = 0 'Position im Buffer auf Anfang setzen
-                    lregf_Stream.Read(lb_Bytes, 0, lregf_Stream.Length) 'Bytes aus dem Buffer holen
+                    lo_Stream.Position = 0 'Position im Buffer auf Anfang setzen
+                    lo_Stream.Read(lb_Bytes, 0, lo_Stream.Length) 'Bytes aus dem Buffer holen
                     lldr_Row("DP01_Img01") = lb_Bytes
                 End If
                 ks000.UpdateData(lldt_Table, llto_WhereVal)
             End If
         End If
-        lpb_IMG1.Dispose()
     End Sub
 
     Public Shared Sub DP01Delete(ByVal AFirmaNr As String, ByVal ASessionID As String)
